@@ -1,0 +1,123 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+using System.Xml.Linq;
+using AgendaNet;
+using Xunit;
+
+// AgendaBD is static and Agenda.xml sits in the current folder.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace AgendaNet.Tests
+{
+    // Each test starts FrmAgenda as Main does, in a folder of its own, and answers the modal
+    // windows it opens (prompts, FrmNovaPessoa) from a timer, since ShowDialog blocks until
+    // the window closes.
+    public class FrmAgendaTests : IDisposable
+    {
+        private const string DoisContatos =
+            "<NewDataSet>" +
+            "<Contatos><Nome>Bruno Lima</Nome><Endereco>Rua A, 10</Endereco><Cidade>Lisboa</Cidade>" +
+            "<Estado>LX</Estado><CodPostal>11000</CodPostal><Telefone>211111111</Telefone><EMail>bruno@exemplo.pt</EMail></Contatos>" +
+            "<Contatos><Nome>Carla Dias</Nome><Endereco>Rua B, 20</Endereco><Cidade>Porto</Cidade>" +
+            "<Estado>PO</Estado><CodPostal>40000</CodPostal><Telefone>222222222</Telefone><EMail>carla@exemplo.pt</EMail></Contatos>" +
+            "</NewDataSet>";
+
+        private readonly string _pastaAnterior = Environment.CurrentDirectory;
+        private readonly string _pasta = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString());
+        private readonly Queue<Action<Form>> _respostas = new Queue<Action<Form>>();
+        private readonly List<string> _janelas = new List<string>();
+        private readonly Timer _timer = new Timer { Interval = 100 };
+        private Form _respondida;
+        private FrmAgenda _form;
+
+        public FrmAgendaTests()
+        {
+            Directory.CreateDirectory(_pasta);
+            Environment.CurrentDirectory = _pasta;
+            _timer.Tick += delegate {
+                Form janela = Application.OpenForms.Cast<Form>().LastOrDefault(f => f.Modal && f.Visible);
+                if (janela != null && janela != _respondida) {
+                    _respondida = janela;
+                    _janelas.Add(janela.Text);
+                    // An unexpected window is closed, so that the test fails instead of hanging.
+                    // The answer runs after this tick: a window that it opens needs the timer.
+                    Action<Form> resposta = _respostas.Count > 0 ? _respostas.Dequeue() : f => f.Close();
+                    janela.BeginInvoke((MethodInvoker)delegate { resposta(janela); });
+                }
+            };
+        }
+
+        public void Dispose()
+        {
+            _timer.Dispose();
+            if (_form != null) _form.Dispose();
+            Environment.CurrentDirectory = _pastaAnterior;
+            Directory.Delete(_pasta, true);
+        }
+
+        private void Iniciar(string agenda)
+        {
+            if (agenda != null) File.WriteAllText("Agenda.xml", agenda);
+            _form = new FrmAgenda();
+            _form.Show();
+            _timer.Start();
+        }
+
+        private T Controle<T>(string nome) where T : Control
+        {
+            return (T)_form.Controls.Find(nome, true)[0];
+        }
+
+        private static Action<Form> Clicar(string botao)
+        {
+            return janela => janela.Controls.OfType<Button>().Single(b => b.Text == botao).PerformClick();
+        }
+
+        private static Action<Form> NovoNome(string nome)
+        {
+            return janela => {
+                janela.Controls.Find("TextBox1", true)[0].Text = nome;
+                Clicar("OK")(janela);
+            };
+        }
+
+        private static string[] Nomes()
+        {
+            return XDocument.Load("Agenda.xml").Descendants("Nome").Select(n => n.Value).ToArray();
+        }
+
+        [Fact]
+        public void StartListsTheContactsAndShowsTheFirst()
+        {
+            Iniciar(DoisContatos);
+
+            DataGrid grade = Controle<DataGrid>("DataGrid1");
+            Assert.Equal("Bruno Lima", grade[0, 0]);
+            Assert.Equal("Carla Dias", grade[1, 0]);
+            Assert.Equal("Bruno Lima", Controle<TextBox>("TextBox1").Text);
+            Assert.Equal("Lisboa", Controle<TextBox>("TextBox3").Text);
+            Assert.Equal("bruno@exemplo.pt", Controle<TextBox>("TextBox7").Text);
+        }
+
+        [Fact]
+        public void NovoAddsANewNameAndRefusesARepeatedOrEmptyOne()
+        {
+            Iniciar(DoisContatos);
+            _respostas.Enqueue(NovoNome("Carla Dias"));
+            _respostas.Enqueue(Clicar("OK"));
+            _respostas.Enqueue(NovoNome(""));
+            _respostas.Enqueue(Clicar("OK"));
+            _respostas.Enqueue(NovoNome("Ana Souza"));
+
+            Controle<Button>("Button1").PerformClick();
+
+            Assert.Equal(new[] { "Novo contato", "Novo contato", "Novo contato", "Novo contato", "Novo contato" }, _janelas);
+            Assert.Equal(new[] { "Bruno Lima", "Carla Dias", "Ana Souza" }, Nomes());
+            Assert.Equal("Ana Souza", Controle<DataGrid>("DataGrid1")[2, 0]);
+        }
+    }
+}
