@@ -24,6 +24,15 @@ namespace AgendaNet
             KeyPress += new KeyPressEventHandler(Form1_KeyPress);
             _pessoaAtual = new CamadaDeNegocios.Pessoa();
             InitializeComponent();
+            // What the user types reaches the contact; text set from code (colocarDados, Limpar)
+            // leaves Modified false. Modified is cleared after each edit, as Mono keeps it set
+            // when Text is assigned.
+            TextBox2.TextChanged += delegate { if (TextBox2.Modified) { TextBox2.Modified = false; _pessoaAtual.Endereco = TextBox2.Text; } };
+            TextBox3.TextChanged += delegate { if (TextBox3.Modified) { TextBox3.Modified = false; _pessoaAtual.Cidade = TextBox3.Text; } };
+            TextBox4.TextChanged += delegate { if (TextBox4.Modified) { TextBox4.Modified = false; _pessoaAtual.Estado = TextBox4.Text; } };
+            TextBox5.TextChanged += delegate { if (TextBox5.Modified) { TextBox5.Modified = false; _pessoaAtual.CodPostal = TextBox5.Text; } };
+            TextBox6.TextChanged += delegate { if (TextBox6.Modified) { TextBox6.Modified = false; _pessoaAtual.Telefone = TextBox6.Text; } };
+            TextBox7.TextChanged += delegate { if (TextBox7.Modified) { TextBox7.Modified = false; _pessoaAtual.EMail = TextBox7.Text; } };
         }
         protected override void Dispose(bool disposing) {
             if (disposing) {
@@ -421,6 +430,8 @@ namespace AgendaNet
             // reports it.
             if (MessageBox.Show("Os dados foram modificados, Deseja salvar as modificações ?", this.Text, MessageBoxButtons.OKCancel) == DialogResult.OK) {
                 _pessoaAtual.Modificar();
+                // Mono's grid keeps drawing the row's old values until it is drawn again.
+                DataGrid1.Invalidate();
             }
         }
         private void Button2_Click(object sender, System.EventArgs e)

@@ -85,6 +85,24 @@ namespace AgendaNet.Tests
             };
         }
 
+        // Types into a field as the keyboard does: a WM_CHAR a character, which also passes
+        // through the form's KeyPreview. The field's text is replaced.
+        private void Digitar(string caixa, string texto)
+        {
+            TextBox controle = Controle<TextBox>(caixa);
+            MethodInfo wndProc = typeof(Control).GetMethod("WndProc", BindingFlags.NonPublic | BindingFlags.Instance);
+            controle.SelectAll();
+            foreach (char c in texto) {
+                wndProc.Invoke(controle, new object[] { Message.Create(controle.Handle, 0x102, (IntPtr)c, IntPtr.Zero) });
+            }
+        }
+
+        private static string Campo(string nome, string coluna)
+        {
+            return XDocument.Load("Agenda.xml").Descendants("Contatos")
+                .Single(c => c.Element("Nome").Value == nome).Element(coluna).Value;
+        }
+
         private static string[] Nomes()
         {
             return XDocument.Load("Agenda.xml").Descendants("Nome").Select(n => n.Value).ToArray();
@@ -118,6 +136,45 @@ namespace AgendaNet.Tests
             Assert.Equal(new[] { "Novo contato", "Novo contato", "Novo contato", "Novo contato", "Novo contato" }, _janelas);
             Assert.Equal(new[] { "Bruno Lima", "Carla Dias", "Ana Souza" }, Nomes());
             Assert.Equal("Ana Souza", Controle<DataGrid>("DataGrid1")[2, 0]);
+        }
+    
+        [Fact]
+        public void TypedChangesAreOfferedForSavingOnARowChange()
+        {
+            Iniciar(DoisContatos);
+            DataGrid grade = Controle<DataGrid>("DataGrid1");
+            _respostas.Enqueue(Clicar("Cancel"));
+            _respostas.Enqueue(Clicar("OK"));
+
+            grade.CurrentRowIndex = 1;
+            Digitar("TextBox3", "Braga");
+            grade.CurrentRowIndex = 0;
+            Assert.Equal("Porto", Campo("Carla Dias", "Cidade"));
+
+            grade.CurrentRowIndex = 1;
+            Assert.Equal("Porto", Controle<TextBox>("TextBox3").Text);
+            Digitar("TextBox3", "Braga");
+            Digitar("TextBox6", "239");
+            grade.CurrentRowIndex = 0;
+
+            Assert.Equal(new[] { "Agenda", "Agenda" }, _janelas);
+            Assert.Equal("Braga", Campo("Carla Dias", "Cidade"));
+            Assert.Equal("239", Campo("Carla Dias", "Telefone"));
+            Assert.Equal("Braga", grade[1, 2]);
+            Assert.Equal("Lisboa", Controle<TextBox>("TextBox3").Text);
+        }
+
+        [Fact]
+        public void ClosingTheWindowOffersToSaveWhatWasTyped()
+        {
+            Iniciar(DoisContatos);
+            _respostas.Enqueue(Clicar("OK"));
+
+            Digitar("TextBox7", "bruno@exemplo.com");
+            _form.Close();
+
+            Assert.Equal(new[] { "Agenda" }, _janelas);
+            Assert.Equal("bruno@exemplo.com", Campo("Bruno Lima", "EMail"));
         }
     }
 }
