@@ -370,6 +370,18 @@ namespace AgendaNet
             sl.Dispose();
 
             // Recupera e exibe os contatos
+            // Mono's DataGrid keeps no row for a table that was empty when it was bound, so it
+            // would neither draw nor select the first contact added. The grid is disabled while
+            // the table is empty (colocarDados), and bound again, before it handles the new
+            // position, once the table has a row.
+            CurrencyManager contatos = (CurrencyManager)BindingContext[CamadaDeNegocios.Pessoa.Contatos];
+            contatos.PositionChanged += delegate {
+                if (!DataGrid1.Enabled && contatos.Count > 0) {
+                    DataGrid1.DataSource = null;
+                    DataGrid1.DataSource = CamadaDeNegocios.Pessoa.Contatos;
+                    DataGrid1.Enabled = true;
+                }
+            };
             DataGrid1.DataSource = CamadaDeNegocios.Pessoa.Contatos;
             colocarDados();
         }
@@ -402,6 +414,8 @@ namespace AgendaNet
                     }
                 }
             } else {
+                // Mono's DataGrid fails when it gets focus or keys while it has no rows.
+                DataGrid1.Enabled = false;
                 Panel1.Enabled = false;
                 Button2.Enabled = false;
                 Limpar(this);

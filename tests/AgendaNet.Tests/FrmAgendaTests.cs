@@ -176,5 +176,22 @@ namespace AgendaNet.Tests
             Assert.Equal(new[] { "Agenda" }, _janelas);
             Assert.Equal("bruno@exemplo.com", Campo("Bruno Lima", "EMail"));
         }
+    
+        [Fact]
+        public void AnEmptyAgendaOpensAndTheContactsAddedCanBeSelected()
+        {
+            Iniciar(null);
+            _respostas.Enqueue(NovoNome("Ana"));
+            _respostas.Enqueue(NovoNome("Bia"));
+            Button novo = Controle<Button>("Button1");
+
+            novo.PerformClick();
+            Assert.Equal("Ana", Controle<TextBox>("TextBox1").Text);
+            novo.PerformClick();
+            Controle<DataGrid>("DataGrid1").CurrentRowIndex = 1;
+
+            Assert.Equal("Bia", Controle<TextBox>("TextBox1").Text);
+            Assert.Equal(new[] { "Ana", "Bia" }, Nomes());
+        }
     }
 }
