@@ -507,11 +507,11 @@ namespace AgendaNet
         }
         private void Form1_KeyPress(object sender, System.Windows.Forms.KeyPressEventArgs e)
         {
-            // Enter (character 13) is turned into Tab so it moves to the next field; this works
+            // Enter (character 13) moves to the next field in tab order, as Tab does; this works
             // because KeyPreview lets the form see keys before its controls.
             if (e.KeyChar == Convert.ToChar(13)) {
                 e.Handled = true;
-                SendKeys.Send("{TAB}");
+                SelectNextControl(ActiveControl, true, true, true, true);
             }
         }
     }

@@ -85,16 +85,22 @@ namespace AgendaNet.Tests
             };
         }
 
-        // Types into a field as the keyboard does: a WM_CHAR a character, which also passes
-        // through the form's KeyPreview. The field's text is replaced.
+        // Sends keys as the keyboard does: a WM_CHAR a character, which also passes through
+        // the form's KeyPreview.
+        private static void Teclar(Control controle, string teclas)
+        {
+            MethodInfo wndProc = typeof(Control).GetMethod("WndProc", BindingFlags.NonPublic | BindingFlags.Instance);
+            foreach (char c in teclas) {
+                wndProc.Invoke(controle, new object[] { Message.Create(controle.Handle, 0x102, (IntPtr)c, IntPtr.Zero) });
+            }
+        }
+
+        // Replaces a field's text by typing.
         private void Digitar(string caixa, string texto)
         {
             TextBox controle = Controle<TextBox>(caixa);
-            MethodInfo wndProc = typeof(Control).GetMethod("WndProc", BindingFlags.NonPublic | BindingFlags.Instance);
             controle.SelectAll();
-            foreach (char c in texto) {
-                wndProc.Invoke(controle, new object[] { Message.Create(controle.Handle, 0x102, (IntPtr)c, IntPtr.Zero) });
-            }
+            Teclar(controle, texto);
         }
 
         private static string Campo(string nome, string coluna)
@@ -192,6 +198,21 @@ namespace AgendaNet.Tests
 
             Assert.Equal("Bia", Controle<TextBox>("TextBox1").Text);
             Assert.Equal(new[] { "Ana", "Bia" }, Nomes());
+        }
+    
+        [Fact]
+        public void EnterMovesToTheNextField()
+        {
+            Iniciar(DoisContatos);
+            Controle<TextBox>("TextBox2").Focus();
+
+            Teclar(_form.ActiveControl, "\r");
+            Assert.Same(Controle<TextBox>("TextBox3"), _form.ActiveControl);
+            Teclar(_form.ActiveControl, "\r");
+            Teclar(_form.ActiveControl, "SP");
+
+            Assert.Equal("SP", Controle<TextBox>("TextBox4").Text);
+            Assert.Equal("Lisboa", Controle<TextBox>("TextBox3").Text);
         }
     }
 }
