@@ -1,11 +1,12 @@
 using System;
 using System.Collections.Generic;
+using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.Threading;
 using System.Windows.Forms;
 using System.Xml.Linq;
-using AgendaNet;
 using Xunit;
 
 // AgendaBD is static and Agenda.xml sits in the current folder.
@@ -30,7 +31,7 @@ namespace AgendaNet.Tests
         private readonly string _pasta = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString());
         private readonly Queue<Action<Form>> _respostas = new Queue<Action<Form>>();
         private readonly List<string> _janelas = new List<string>();
-        private readonly Timer _timer = new Timer { Interval = 100 };
+        private readonly System.Windows.Forms.Timer _timer = new System.Windows.Forms.Timer { Interval = 100 };
         private Form _respondida;
         private FrmAgenda _form;
 
@@ -128,6 +129,34 @@ namespace AgendaNet.Tests
         }
 
         [Fact]
+        public void TheSplashWaitsForTheLoaderThreadAndForItsSeconds()
+        {
+            Thread lento = new Thread(() => Thread.Sleep(1500));
+            lento.Start();
+            using (FrmSplash splash = new FrmSplash(0, ref lento)) splash.ShowDialog();
+            Assert.False(lento.IsAlive);
+
+            Thread terminado = new Thread(() => { });
+            terminado.Start();
+            terminado.Join();
+            Stopwatch tempo = Stopwatch.StartNew();
+            using (FrmSplash splash = new FrmSplash(1, ref terminado)) splash.ShowDialog();
+            Assert.True(tempo.ElapsedMilliseconds >= 1000);
+        }
+
+        [Fact]
+        public void SelectingARowShowsItsContact()
+        {
+            Iniciar(DoisContatos);
+
+            Controle<DataGrid>("DataGrid1").CurrentRowIndex = 1;
+
+            Assert.Equal("Carla Dias", Controle<TextBox>("TextBox1").Text);
+            Assert.Equal("Porto", Controle<TextBox>("TextBox3").Text);
+            Assert.Empty(_janelas);
+        }
+
+        [Fact]
         public void NovoAddsANewNameAndRefusesARepeatedOrEmptyOne()
         {
             Iniciar(DoisContatos);
@@ -213,6 +242,46 @@ namespace AgendaNet.Tests
 
             Assert.Equal("SP", Controle<TextBox>("TextBox4").Text);
             Assert.Equal("Lisboa", Controle<TextBox>("TextBox3").Text);
+        }
+    
+        [Fact]
+        public void ExcluirDeletesTheContactOnlyOnceConfirmed()
+        {
+            Iniciar(DoisContatos);
+            _respostas.Enqueue(Clicar("Cancel"));
+            _respostas.Enqueue(Clicar("OK"));
+            _respostas.Enqueue(Clicar("OK"));
+            Button excluir = Controle<Button>("Button2");
+
+            excluir.PerformClick();
+            Assert.Equal(new[] { "Bruno Lima", "Carla Dias" }, Nomes());
+            excluir.PerformClick();
+            Assert.Equal(new[] { "Carla Dias" }, Nomes());
+            Assert.Equal("Carla Dias", Controle<TextBox>("TextBox1").Text);
+            excluir.PerformClick();
+
+            Assert.Empty(Nomes());
+            Assert.Equal("", Controle<TextBox>("TextBox1").Text);
+            Assert.False(excluir.Enabled);
+        }
+
+        [Fact]
+        public void EncerrarOffersToSaveThenClosesOnceConfirmed()
+        {
+            Iniciar(DoisContatos);
+            _respostas.Enqueue(Clicar("OK"));
+            _respostas.Enqueue(Clicar("Cancel"));
+            _respostas.Enqueue(Clicar("OK"));
+            Button encerrar = Controle<Button>("Button3");
+
+            Digitar("TextBox2", "Rua C, 30");
+            encerrar.PerformClick();
+            Assert.False(_form.IsDisposed);
+            Assert.Equal("Rua C, 30", Campo("Bruno Lima", "Endereco"));
+            encerrar.PerformClick();
+
+            Assert.True(_form.IsDisposed);
+            Assert.Equal(3, _janelas.Count);
         }
     }
 }
