@@ -172,7 +172,7 @@ namespace AgendaNet.Tests
             Assert.Equal(new[] { "Bruno Lima", "Carla Dias", "Ana Souza" }, Nomes());
             Assert.Equal("Ana Souza", Controle<DataGrid>("DataGrid1")[2, 0]);
         }
-    
+
         [Fact]
         public void TypedChangesAreOfferedForSavingOnARowChange()
         {
@@ -211,7 +211,7 @@ namespace AgendaNet.Tests
             Assert.Equal(new[] { "Agenda" }, _janelas);
             Assert.Equal("bruno@exemplo.com", Campo("Bruno Lima", "EMail"));
         }
-    
+
         [Fact]
         public void AnEmptyAgendaOpensAndTheContactsAddedCanBeSelected()
         {
@@ -228,7 +228,7 @@ namespace AgendaNet.Tests
             Assert.Equal("Bia", Controle<TextBox>("TextBox1").Text);
             Assert.Equal(new[] { "Ana", "Bia" }, Nomes());
         }
-    
+
         [Fact]
         public void EnterMovesToTheNextField()
         {
@@ -243,7 +243,7 @@ namespace AgendaNet.Tests
             Assert.Equal("SP", Controle<TextBox>("TextBox4").Text);
             Assert.Equal("Lisboa", Controle<TextBox>("TextBox3").Text);
         }
-    
+
         [Fact]
         public void ExcluirDeletesTheContactOnlyOnceConfirmed()
         {
