@@ -24,10 +24,12 @@ Public Class AgendaBD
             _ds.ReadXml("Agenda.xml")
         Catch
             Console.WriteLine("Erro ao ler o arquivo de dados XML.")
+            ' A file that is there but can't be read is not taken as empty, so no save overwrites it.
+            If System.IO.File.Exists("Agenda.xml") Then Throw
         End Try
 
-        ' Set even when reading fails, such as on a missing file. The table then starts empty
-        ' and the next save creates the file.
+        ' Set when the file is missing too. The table then starts empty and the next save
+        ' creates the file.
         _dtCarregados = True
 
     End Sub

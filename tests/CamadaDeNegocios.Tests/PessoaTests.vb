@@ -34,6 +34,10 @@ Public Class PessoaTests
         Dim ana As New Pessoa()
         Assert.True(ana.Observar("Ana d'Ávila"))
         Assert.Equal(String.Empty, ana.Cidade)
+
+        ' A file that is there but partly written is not taken as an agenda to save over.
+        File.WriteAllText("Agenda.xml", "<NewDataSet><Contatos><Nome>Ana</Nome>")
+        Assert.ThrowsAny(Of Exception)(Sub() Pessoa.ObservarContactos())
     End Sub
 
     <Fact>
