@@ -362,7 +362,8 @@ namespace AgendaNet
             oThread.Start();
 
             // Enquanto os contatos não são carregados exibe a tela de Splash
-            while (!oThread.IsAlive) { }
+            // A loader that has already ended counts as started, or this would wait forever.
+            while (!oThread.IsAlive && (oThread.ThreadState & ThreadState.Stopped) == 0) { }
             // The splash is modal and receives the loader thread, so this call blocks the form
             // until the splash closes; the grid must not be bound before then.
             FrmSplash sl = new FrmSplash(5, ref oThread);
