@@ -466,8 +466,9 @@ namespace AgendaNet
         private void DataGrid1_CurrentCellChanged(object sender, System.EventArgs e)
         {
             // Moving to another cell in the same row keeps the same name and does nothing; only a
-            // change of row reloads the fields, after the save prompt.
-            if (Microsoft.VisualBasic.CompilerServices.StringType.StrCmp(_pessoaAtual.Nome, DataGrid1[DataGrid1.CurrentRowIndex, 0].ToString(), false) != 0) {
+            // change of row reloads the fields, after the save prompt. With no current row (-1)
+            // there is no name to read, and nothing is done.
+            if (DataGrid1.CurrentRowIndex >= 0 && Microsoft.VisualBasic.CompilerServices.StringType.StrCmp(_pessoaAtual.Nome, DataGrid1[DataGrid1.CurrentRowIndex, 0].ToString(), false) != 0) {
                 if (_pessoaAtual.DadosModificados) {
                     SalvarModificacoes();
                 }
