@@ -4,7 +4,6 @@ using System.ComponentModel;
 using System.Windows.Forms;
 using System.Threading;
 using System.Runtime.CompilerServices;
-using Microsoft.VisualBasic;
 
 namespace AgendaNet
 {
@@ -430,15 +429,14 @@ namespace AgendaNet
                 colocarDados();
             }
             // Insere a nova pessoa
-            object frmNovaPessoa = new FrmNovaPessoa();
-            // The dialog is shown through late binding; the comparison is 0 only when ShowDialog
-            // returned OK, and only then is the view refreshed.
-            if (Microsoft.VisualBasic.CompilerServices.ObjectType.ObjTst(Microsoft.VisualBasic.CompilerServices.LateBinding.LateGet(frmNovaPessoa, null, "ShowDialog", new object[] { this }, null, null), DialogResult.OK, false) == 0) {
+            FrmNovaPessoa frmNovaPessoa = new FrmNovaPessoa();
+            // Only when the dialog returns OK is the view refreshed.
+            if (frmNovaPessoa.ShowDialog(this) == DialogResult.OK) {
                 colocarDados();
             }
             // Dispose runs whatever the dialog result was, because a form shown with ShowDialog is
             // not disposed when it closes.
-            Microsoft.VisualBasic.CompilerServices.LateBinding.LateCall(frmNovaPessoa, null, "Dispose", new object[0], null, null);
+            frmNovaPessoa.Dispose();
         }
         private void SalvarModificacoes() {
             // Cancel discards nothing and saves nothing; the changed flag is left as the contact
@@ -452,7 +450,7 @@ namespace AgendaNet
         private void Button2_Click(object sender, System.EventArgs e)
         {
             // An empty name means no contact is loaded, so the delete prompt is skipped.
-            if (Microsoft.VisualBasic.CompilerServices.StringType.StrCmp(_pessoaAtual.Nome, string.Empty, false) != 0) {
+            if (_pessoaAtual.Nome != string.Empty) {
                 if (MessageBox.Show("Confirma exclusão do contato: " + _pessoaAtual.Nome + " da Agenda ? ", this.Text, MessageBoxButtons.OKCancel) == DialogResult.OK) {
                     if (_pessoaAtual.Excluir()) {
                         // The data source is assigned again after a successful delete so the grid
@@ -468,7 +466,7 @@ namespace AgendaNet
             // Moving to another cell in the same row keeps the same name and does nothing; only a
             // change of row reloads the fields, after the save prompt. With no current row (-1)
             // there is no name to read, and nothing is done.
-            if (DataGrid1.CurrentRowIndex >= 0 && Microsoft.VisualBasic.CompilerServices.StringType.StrCmp(_pessoaAtual.Nome, DataGrid1[DataGrid1.CurrentRowIndex, 0].ToString(), false) != 0) {
+            if (DataGrid1.CurrentRowIndex >= 0 && _pessoaAtual.Nome != DataGrid1[DataGrid1.CurrentRowIndex, 0].ToString()) {
                 if (_pessoaAtual.DadosModificados) {
                     SalvarModificacoes();
                 }
