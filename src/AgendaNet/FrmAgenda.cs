@@ -35,7 +35,7 @@ namespace AgendaNet
         }
         protected override void Dispose(bool disposing) {
             if (disposing) {
-                if (!(components == null)) {
+                if (components != null) {
                     components.Dispose();
                 }
             }
@@ -48,11 +48,11 @@ namespace AgendaNet
             }
             [MethodImpl(MethodImplOptions.Synchronized)]
             set {
-                if (!(_DataGrid1 == null)) {
+                if (_DataGrid1 != null) {
                     _DataGrid1.CurrentCellChanged -= new EventHandler(DataGrid1_CurrentCellChanged);
                 }
                 _DataGrid1 = value;
-                if (!(_DataGrid1 == null)) {
+                if (_DataGrid1 != null) {
                     _DataGrid1.CurrentCellChanged += new EventHandler(DataGrid1_CurrentCellChanged);
                 }
             }
@@ -507,9 +507,9 @@ namespace AgendaNet
         }
         private void Form1_KeyPress(object sender, System.Windows.Forms.KeyPressEventArgs e)
         {
-            // Enter (character 13) moves to the next field in tab order, as Tab does; this works
-            // because KeyPreview lets the form see keys before its controls.
-            if (e.KeyChar == Convert.ToChar(13)) {
+            // Enter moves to the next field in tab order, as Tab does; this works because
+            // KeyPreview lets the form see keys before its controls.
+            if (e.KeyChar == (char)Keys.Enter) {
                 e.Handled = true;
                 SelectNextControl(ActiveControl, true, true, true, true);
             }

@@ -14,7 +14,7 @@ namespace AgendaNet
         }
         protected override void Dispose(bool disposing) {
             if (disposing) {
-                if (!(components == null)) {
+                if (components != null) {
                     components.Dispose();
                 }
             }

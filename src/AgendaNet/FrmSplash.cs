@@ -21,7 +21,7 @@ namespace AgendaNet
         }
         protected override void Dispose(bool disposing) {
             if (disposing) {
-                if (!(components == null)) {
+                if (components != null) {
                     components.Dispose();
                 }
             }
