@@ -4,11 +4,11 @@ Imports System.Xml
 Public Class AgendaBD
 
     Private Shared _ds As DataSet
-    Private Shared _dtCarregados As Boolean = False
+    Private Shared _dadosCarregados As Boolean = False
 
     Public Shared ReadOnly Property DadosCarregados() As Boolean
         Get
-            Return _dtCarregados
+            Return _dadosCarregados
         End Get
     End Property
 
@@ -30,7 +30,7 @@ Public Class AgendaBD
 
         ' Set when the file is missing too. The table then starts empty and the next save
         ' creates the file.
-        _dtCarregados = True
+        _dadosCarregados = True
 
     End Sub
 
@@ -61,7 +61,7 @@ Public Class AgendaBD
 
         If results.Length > 0 Then
             ' Only the first match is returned. NovoReg rejects duplicate names.
-            Return results.GetValue(0)
+            Return results(0)
         Else
             Return Nothing
         End If
